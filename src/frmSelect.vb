@@ -18,7 +18,7 @@ Imports MUGPDAImportUI
 Public Class frmSelect
 	Inherits System.Windows.Forms.Form
 
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\"
 
     Private m_sCommURL As String
     Private m_sSQLServer As String
@@ -532,7 +532,7 @@ HandleErr:
             oPalmField = m_cPalmFields.Item(lPalmFieldIndex)
             ' Each field column takes a third of the list width, and the rest are reached by
             ' scrolling.
-            lsvResults.Columns.Add(oPalmField.Prompt, lsvResults.Width / 3, HorizontalAlignment.Left)
+            lsvResults.Columns.Add(oPalmField.Prompt, lsvResults.Width \ 3, HorizontalAlignment.Left)
         Next
 
         ' add data
@@ -665,7 +665,7 @@ HandleErr:
         Dim oPalmField As clsPalmField
         For lPalmFieldIndex = 1 To lDisplayFieldsCount
             oPalmField = m_cPalmFields.Item(lPalmFieldIndex)
-            lsvResults.Columns.Add(oPalmField.Prompt, lsvResults.Width / 3, HorizontalAlignment.Left)
+            lsvResults.Columns.Add(oPalmField.Prompt, lsvResults.Width \ 3, HorizontalAlignment.Left)
         Next
 
         ' add data
@@ -847,7 +847,7 @@ HandleErr:
                     ' Blank names and R_ID are left out because R_ID already sits in the hidden
                     ' second column.
                     If Trim(sNextColumns(lColumnIndex)) <> "" And Trim(sNextColumns(lColumnIndex)) <> "R_ID" Then
-                        lsvResults.Columns.Add(Trim(sNextColumns(lColumnIndex)), lsvResults.Width / 3, HorizontalAlignment.Left)
+                        lsvResults.Columns.Add(Trim(sNextColumns(lColumnIndex)), lsvResults.Width \ 3, HorizontalAlignment.Left)
                     End If
                 Next
             End If

@@ -1,0 +1,73 @@
+Imports System.IO
+
+''' <summary>
+''' The list of local .ldb records (Local=1), read from the ldb folder beside BrateBex.dll.
+''' </summary>
+<TestFixture>
+Public Class LocalListTests
+
+    Private ReadOnly m_sFolder As String = Path.Combine(Path.GetDirectoryName(GetType(clsBrateBex).Assembly.Location), "ldb")
+
+    <TearDown>
+    Public Sub RemoveFolder()
+        If Directory.Exists(m_sFolder) Then Directory.Delete(m_sFolder, True)
+    End Sub
+
+    ''' <summary>
+    ''' A record in the .ldb layout: each line a 128 wide name, the first value after it and every
+    ''' later value from column 513, and a line starting with Z after the last field.
+    ''' </summary>
+    Private Sub WriteRecord(ByVal sR_ID As String, ByVal sLastName As String, ByVal sAge As String)
+        File.WriteAllText(Path.Combine(m_sFolder, sR_ID & ".ldb"),
+            "R_ID".PadRight(128) & sR_ID & vbCrLf & "LastName".PadRight(512) & sLastName & vbCrLf & "Age".PadRight(512) & sAge & vbCrLf & "Z" & vbCrLf)
+    End Sub
+
+    <Test>
+    Public Sub ListsLocalRecordsAndOpensTheSelectedOne()
+        Directory.CreateDirectory(m_sFolder)
+        WriteRecord("501", "Brown", "52")
+        WriteRecord("502", "Green", "27")
+        Dim oBrateBex As New clsBrateBex
+        oBrateBex.Local = 1
+
+        Drive(AddressOf oBrateBex.Display,
+              Function()
+                  Dim oForm As frmSelect = Shown(Of frmSelect)()
+                  If oForm Is Nothing OrElse Not oForm.lblMatches.Visible Then Return False
+                  Assert.AreEqual({"Row", "R_ID", "LastName", "Age"}, oForm.lsvResults.Columns.Cast(Of ColumnHeader).Select(Function(oColumn) oColumn.Text).ToArray())
+                  Assert.AreEqual("2 local records", oForm.lblMatches.Text)
+                  Dim oGreen As ListViewItem = oForm.lsvResults.Items.Cast(Of ListViewItem).Single(Function(oItem) oItem.SubItems(1).Text = "502")
+                  Assert.AreEqual({"Green", "27"}, {oGreen.SubItems(2).Text, oGreen.SubItems(3).Text})
+                  oForm.lsvResults.SelectedItems.Clear()
+                  oGreen.Selected = True
+                  Press(oForm.btnSelect)
+                  Return True
+              End Function,
+              Function()
+                  Dim oRecord As Form = Dialog("Record")
+                  If oRecord Is Nothing Then Return False
+                  StringAssert.Contains("R_ID 502", oRecord.Controls("lblRecord").Text)
+                  StringAssert.Contains("Local True", oRecord.Controls("lblRecord").Text)
+                  Click(oRecord, "OK")
+                  Return True
+              End Function,
+              Function()
+                  Press(Shown(Of frmSelect)().btnCancel)
+                  Return True
+              End Function)
+    End Sub
+
+    <Test>
+    Public Sub MissingFolderIsReported()
+        Dim oBrateBex As New clsBrateBex
+        oBrateBex.Local = 1
+
+        Drive(AddressOf oBrateBex.Display,
+              Answer("Select", "Local DB directory does not exist (", "OK"),
+              Function()
+                  Press(Shown(Of frmSelect)().btnCancel)
+                  Return True
+              End Function)
+    End Sub
+
+End Class
