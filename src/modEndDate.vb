@@ -6,11 +6,11 @@ Module modEndDate
 
         sValue2 = Value1
 
-        ' Only DateTime fields with a parseable Value1 are changed; any other input is returned as
-        ' given.
+        ' A DateTime field's parseable Value1 becomes the end of that day, MM/dd/yyyy 23:59; any
+        ' other input is returned as given.
         If FieldType = "DateTime" Then
             If IsDate(Value1) Then
-                sValue2 = Format(Value1, "mm/dd/yyyy") & " 23:59"
+                sValue2 = Format(CDate(Value1), "MM/dd/yyyy") & " 23:59"
             End If
         End If
 
@@ -29,7 +29,7 @@ Module modEndDate
         'Set or Create a default End Date when only has the Start and is in
         'DateTime format.  (the only valid input at this point is a Date format field).
         If (Len(Trim(Value1)) > 0) And (IsDate(Value1)) And (Len(Trim(Value2)) = 0) Then
-            sValue2 = Format(Value1, "mm/dd/yyyy") & " 23:59"
+            sValue2 = Format(CDate(Value1), "MM/dd/yyyy") & " 23:59"
         Else
             ' When both dates carry no time of day, the end moves to 23:59 so the range covers the
             ' whole end day; otherwise Value2 is kept.
@@ -39,7 +39,7 @@ Module modEndDate
                 If DatePart("h", dStartDate) = 0 And DatePart("n", dStartDate) = 0 And
                 DatePart("s", dStartDate) = 0 And DatePart("h", dEndDate) = 0 And
                 DatePart("n", dEndDate) = 0 And DatePart("s", dEndDate) = 0 Then
-                    sValue2 = Format(Value2, "mm/dd/yyyy") & " 23:59"
+                    sValue2 = Format(CDate(Value2), "MM/dd/yyyy") & " 23:59"
                 End If
             End If
         End If
