@@ -56,6 +56,7 @@ Namespace MUGPDAImportUI
                 Next
                 btnOK.Text = "OK"
                 btnOK.Location = New Point(112, 75)
+                btnOK.Size = New Size(56, 24)
                 btnOK.DialogResult = DialogResult.OK
                 btnCancel.Text = "Cancel"
                 btnCancel.Location = New Point(176, 75)

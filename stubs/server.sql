@@ -277,4 +277,41 @@ BEGIN
     DELETE r FROM Records r WHERE r.R_ID = R_ID AND r.D_ID = D_ID;
 END //
 
+-- The record RecordId of database TopD_ID.
+CREATE OR REPLACE PROCEDURE RecordRetrieveId(IN TopD_ID VARCHAR(255), IN RecordId VARCHAR(255))
+BEGIN
+    CREATE TEMPORARY TABLE IF NOT EXISTS RecordPick (R_ID INT PRIMARY KEY);
+    DELETE FROM RecordPick;
+    INSERT INTO RecordPick (R_ID) SELECT r.R_ID FROM Records r WHERE r.R_ID = RecordId;
+    CALL RecordsListPicked(TopD_ID);
+END //
+
+-- The records of database TopD_ID among the first NumRIDs of the ids R_ID, R_ID2 ... R_ID10.
+CREATE OR REPLACE PROCEDURE RecordRetrieveGroup(IN TopD_ID VARCHAR(255), IN NumRIDs INT,
+    IN R_ID VARCHAR(255), IN R_ID2 VARCHAR(255), IN R_ID3 VARCHAR(255), IN R_ID4 VARCHAR(255), IN R_ID5 VARCHAR(255), IN R_ID6 VARCHAR(255), IN R_ID7 VARCHAR(255), IN R_ID8 VARCHAR(255), IN R_ID9 VARCHAR(255), IN R_ID10 VARCHAR(255))
+BEGIN
+    CREATE TEMPORARY TABLE IF NOT EXISTS RecordPick (R_ID INT PRIMARY KEY);
+    DELETE FROM RecordPick;
+    INSERT INTO RecordPick (R_ID) SELECT r.R_ID FROM Records r WHERE r.R_ID IN (
+        IF(NumRIDs >= 1, R_ID, NULL),
+        IF(NumRIDs >= 2, R_ID2, NULL),
+        IF(NumRIDs >= 3, R_ID3, NULL),
+        IF(NumRIDs >= 4, R_ID4, NULL),
+        IF(NumRIDs >= 5, R_ID5, NULL),
+        IF(NumRIDs >= 6, R_ID6, NULL),
+        IF(NumRIDs >= 7, R_ID7, NULL),
+        IF(NumRIDs >= 8, R_ID8, NULL),
+        IF(NumRIDs >= 9, R_ID9, NULL),
+        IF(NumRIDs >= 10, R_ID10, NULL));
+    CALL RecordsListPicked(TopD_ID);
+END //
+
+-- Stands in for the print matcher: the records of database TopD_ID whose stored print of that
+-- finger holds the same image bytes.
+CREATE OR REPLACE PROCEDURE SearchFingerprint(IN TopD_ID VARCHAR(255), IN Finger VARCHAR(255), IN Image LONGBLOB)
+BEGIN
+    SELECT p.R_ID FROM Prints p JOIN Records r ON r.R_ID = p.R_ID
+    WHERE r.D_ID = TopD_ID AND p.Finger = Finger AND p.Image = Image ORDER BY p.R_ID;
+END //
+
 DELIMITER ;

@@ -37,6 +37,7 @@ Public Class SearchScreenTests
                       Next
                   Next
                   Assert.AreEqual(2, oForm.tabLayout.TabPages.Count)
+                  Assert.IsFalse(oForm.mnuFingerSearch.Enabled)
                   Assert.AreEqual({"Name prompt", "Age prompt", "Born prompt", "Booked prompt", "Sex prompt", "City prompt", "Street prompt", "Zip prompt"}, sPrompts)
                   Assert.AreEqual({"", "Female", "Male"}, sCodes)
                   Assert.IsTrue(oForm.tabLayout.TabPages(0).Controls.OfType(Of TextBox).Any())
