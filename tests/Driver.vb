@@ -74,6 +74,19 @@ Friend Module Driver
     End Function
 
     ''' <summary>
+    ''' A step that waits for the record screen stand-in, checks that it shows sText and closes it.
+    ''' </summary>
+    Friend Function Record(ByVal sText As String) As Func(Of Boolean)
+        Return Function()
+                   Dim oRecord As Form = Dialog("Record")
+                   If oRecord Is Nothing Then Return False
+                   StringAssert.Contains(sText, oRecord.Controls("lblRecord").Text)
+                   Click(oRecord, "OK")
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
     ''' Clicks the button with that text among the form's controls.
     ''' </summary>
     Friend Sub Click(ByVal oForm As Form, ByVal sButton As String)

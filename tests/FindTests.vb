@@ -120,13 +120,7 @@ Public Class FindTests
                    Press(oForm.btnSelect)
                    Return True
                End Function,
-               Function()
-                   Dim oRecord As Form = Dialog("Record")
-                   If oRecord Is Nothing Then Return False
-                   StringAssert.StartsWith("D_ID 7, R_ID 104", oRecord.Controls("lblRecord").Text)
-                   Click(oRecord, "OK")
-                   Return True
-               End Function}.Concat(CloseBoth).ToArray())
+               Record("D_ID 7, R_ID 104" & vbCrLf)}.Concat(CloseBoth).ToArray())
     End Sub
 
     <Test>

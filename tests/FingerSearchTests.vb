@@ -71,14 +71,7 @@ Public Class FingerSearchTests
 
     <Test>
     Public Sub CaptureMatchingOneRecordOpensItAtOnce()
-        SearchFinger("A", "2",
-                     Function()
-                         Dim oRecord As Form = Dialog("Record")
-                         If oRecord Is Nothing Then Return False
-                         Assert.AreEqual("D_ID 7, R_ID 301" & vbCrLf & "Local False, FPSearchHit True", oRecord.Controls("lblRecord").Text)
-                         Click(oRecord, "OK")
-                         Return True
-                     End Function)
+        SearchFinger("A", "2", Record("D_ID 7, R_ID 301" & vbCrLf & "Local False, FPSearchHit True"))
     End Sub
 
     <Test>

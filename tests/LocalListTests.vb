@@ -43,14 +43,7 @@ Public Class LocalListTests
                   Press(oForm.btnSelect)
                   Return True
               End Function,
-              Function()
-                  Dim oRecord As Form = Dialog("Record")
-                  If oRecord Is Nothing Then Return False
-                  StringAssert.Contains("R_ID 502", oRecord.Controls("lblRecord").Text)
-                  StringAssert.Contains("Local True", oRecord.Controls("lblRecord").Text)
-                  Click(oRecord, "OK")
-                  Return True
-              End Function,
+              Record("R_ID 502" & vbCrLf & "Local True"),
               Function()
                   Press(Shown(Of frmSelect)().btnCancel)
                   Return True
