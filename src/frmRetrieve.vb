@@ -255,6 +255,7 @@ Public Class frmRetrieve
         ' at once and then closes this form.
         If m_bLocal Then
             'Form is being called locally, so we don't need to do any PDA-specific stuff
+            m_oMUGPDADisplayStatus.HideStatus()
             Return 0
         End If
 

@@ -938,8 +938,12 @@ HandleErr:
             sNextLine = ioFile.ReadLine
             ' Reading stops at the first line starting with "Z" or with one of the DWPEXPORT
             ' markers. A line whose first character is Z always ends the record, whatever follows
-            ' it.
-            If Mid(sNextLine, 1, Len("Z")) = "Z" Then
+            ' it. A file that ends before any of them makes the file fail.
+            If sNextLine Is Nothing Then
+                m_sLastError = "No trailer in local data file (" & sFileName & ")."
+                ioFile.Close()
+                Exit Function
+            ElseIf Mid(sNextLine, 1, Len("Z")) = "Z" Then
                 ' end of DB image
                 bTrailerFound = True
             ElseIf Mid(sNextLine, 1, Len("DWPEXPORTIMAGE")) = "DWPEXPORTIMAGE" Then
@@ -965,6 +969,7 @@ HandleErr:
                     ' id. Any other first field makes the file fail.
                     If Trim(Mid(sNextLine, 1, 128)) <> "R_ID" Then
                         m_sLastError = "Expected R_ID first column - read " & Trim(Mid(sNextLine, 1, 128))
+                        ioFile.Close()
                         Exit Function
                     End If
                     sData(lIndex) = Trim(Mid(sNextLine, 129))
@@ -975,12 +980,14 @@ HandleErr:
                 lIndex = lIndex + 1
             End If
         Loop
+        ioFile.Close()
 
         GetDataFromLocalDataFile = 0
         Exit Function
 
 HandleErr:
         m_sLastError = "frmSelect.GetDataFromLocalDataFile: " & Err.Number & " - " & Err.Description
+        If Not ioFile Is Nothing Then ioFile.Close()
         Exit Function
     End Function
 

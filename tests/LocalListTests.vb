@@ -38,6 +38,10 @@ Public Class LocalListTests
                   Assert.AreEqual("2 local records", oForm.lblMatches.Text)
                   Dim oGreen As ListViewItem = oForm.lsvResults.Items.Cast(Of ListViewItem).Single(Function(oItem) oItem.SubItems(1).Text = "502")
                   Assert.AreEqual({"Green", "27"}, {oGreen.SubItems(2).Text, oGreen.SubItems(3).Text})
+                  ' Each file is closed once it is read: none is still held open.
+                  For Each sFile As String In Directory.GetFiles(m_sFolder)
+                      File.Open(sFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+                  Next
                   oForm.lsvResults.SelectedItems.Clear()
                   oGreen.Selected = True
                   Press(oForm.btnSelect)
@@ -50,13 +54,21 @@ Public Class LocalListTests
               End Function)
     End Sub
 
-    <Test>
-    Public Sub MissingFolderIsReported()
+    ''' <summary>
+    ''' A missing folder, and a file whose R_ID line is its last, with no trailer, are each reported.
+    ''' </summary>
+    <TestCase("", "Local DB directory does not exist (")>
+    <TestCase("R_ID", "No trailer in local data file (")>
+    Public Sub UnreadableLocalStoreIsReported(ByVal sFirstField As String, ByVal sMessage As String)
+        If sFirstField <> "" Then
+            Directory.CreateDirectory(m_sFolder)
+            File.WriteAllText(Path.Combine(m_sFolder, "503.ldb"), sFirstField.PadRight(128) & "503" & vbCrLf)
+        End If
         Dim oBrateBex As New clsBrateBex
         oBrateBex.Local = 1
 
         Drive(AddressOf oBrateBex.Display,
-              Answer("Select", "Local DB directory does not exist (", "OK"),
+              Answer("Select", sMessage, "OK"),
               Function()
                   Press(Shown(Of frmSelect)().btnCancel)
                   Return True
