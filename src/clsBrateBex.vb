@@ -119,8 +119,8 @@ Public Class clsBrateBex
 		Get
 			Return m_sParent_D_ID
 		End Get
-		Set(ByVal sTop_D_ID As String)
-			m_sParent_D_ID = sTop_D_ID
+		Set(ByVal sParent_D_ID As String)
+			m_sParent_D_ID = sParent_D_ID
 		End Set
 	End Property
 

@@ -57,7 +57,7 @@ Public Class frmRetrieve
     Private m_sLastError As String
 #End Region
 
-#Region "Properites"
+#Region "Properties"
     ''' <summary>
     ''' Connection and identity properties must be set before Display, because init uses them
     ''' straight away.
@@ -301,9 +301,9 @@ ErrorHandler:
         PlaceControls()
     End Sub
     Private Sub PlaceControls()
-        Dim oDevice As New MUGPDADisplayForm.clsMUGPDADisplayForm()
+        Dim oDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm()
         Dim nLeft As Long, nTop As Long, nWidth As Long, nHeight As Long
-        oDevice.GetWorkingDimensions(Me, nTop, nLeft, nHeight, nWidth, InputPanel1)
+        oDisplayForm.GetWorkingDimensions(Me, nTop, nLeft, nHeight, nWidth, InputPanel1)
         ' Buttons sit 8 px above the bottom of the working area. The tabs fill the space down to 8
         ' px above the buttons. With nTop 0, nHeight 268 and buttons 24 high, buttons go to y 244
         ' and the tabs get height 236.
@@ -593,7 +593,7 @@ ErrorHandler:
         Dim oTabPage As TabPage
         Dim nLeftInputX As Long
         Dim sErrStr As String
-        Dim oControlCollection As Control
+        Dim oControl As Control
         Dim nWidth As Long
         Dim nHeight As Long = 24
         Dim nLeftX As Long = 5
@@ -629,19 +629,19 @@ ErrorHandler:
                 Return nRetError
             End If
 
-            nResult = DisplayLayoutInput(oPalmField, oTabPage, New Point(nLeftInputX, nY), New Size(nWidth, nHeight), oControlCollection, sErrStr)
+            nResult = DisplayLayoutInput(oPalmField, oTabPage, New Point(nLeftInputX, nY), New Size(nWidth, nHeight), oControl, sErrStr)
             If nResult <> 0 Then
                 m_sLastError = sErrStr
                 Return nRetError
             End If
 
             If nLoop = 1 Then
-                oControlCollection.Focus()
+                oControl.Focus()
             End If
 
             ' Controls are keyed by the field Tag. Hashtable.Add throws on a duplicate Tag, and
             ' the handler turns that into an init failure.
-            m_cControls.Add(oPalmField.Tag, oControlCollection)
+            m_cControls.Add(oPalmField.Tag, oControl)
 
             ' MC75 hardware gets 20 px between rows instead of 5.
             If m_oDevice.GetHardware() = "MC75" Then
@@ -1060,7 +1060,7 @@ ErrorHandler:
         Dim nResult As Integer
         Dim oResponse As System.Windows.Forms.DialogResult
         Dim oFingerImage() As Byte
-        Dim nIFImportType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
+        Dim nImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         Dim sFinger As String
         Dim nRIDsCount As Integer
         Dim sRIDs() As String
@@ -1098,7 +1098,7 @@ ErrorHandler:
         End With
 
         oFingerImage = oImportUI.ImageByteArray()
-        nIFImportType = oImportUI.ImageType()
+        nImageType = oImportUI.ImageType()
         sFinger = oImportUI.Finger
 
         oResponse = DialogResult.Retry

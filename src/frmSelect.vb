@@ -315,13 +315,13 @@ HandleErr:
     End Function
 
     Private Sub PlaceControls()
-        Dim DisplayFormG As New clsMUGPDADisplayForm
+        Dim DisplayForm As New clsMUGPDADisplayForm
         Dim Top As Long
         Dim Left As Long
         Dim Height As Long
         Dim Width As Long
 
-        DisplayFormG.GetWorkingDimensions(Me, Top, Left, Height, Width, InputPanel1)
+        DisplayForm.GetWorkingDimensions(Me, Top, Left, Height, Width, InputPanel1)
 
         ' Controls are stacked up from the bottom of the working area with 8-pixel gaps. For
         ' example, with Top 0, Height 272 and 24-high buttons, buttons sit at 240, a 16-high label
@@ -618,7 +618,7 @@ HandleErr:
         ' this parameter (RecordID) needs positioning so it comes after
         ' the others (so that any of the records in the family may be specified
         ' to get the results set)
-        Param = New clsCommDBParam("RecordId", 1, False, CStr(0), Nothing, False)
+        Param = New clsCommDBParam("RecordId", 1, False, "0", Nothing, False)
         Params.Add(Param)
 
         With m_oMUGPDACommXML
@@ -806,7 +806,7 @@ HandleErr:
         Dim sFileName As String
         Dim sColumns() As String
         Dim sData() As String
-        Dim sNextColumns() As String
+        Dim sFirstColumns() As String
 
         On Error GoTo HandleErr
         DisplayResultListLocal = 1
@@ -841,13 +841,13 @@ HandleErr:
             ' when its field name matches the first file's name at the same position, so all files
             ' are expected to share the first file's field order.
             If lFileIndex = LBound(sFileNames) Then
-                sNextColumns = sColumns
+                sFirstColumns = sColumns
 
-                For lColumnIndex = LBound(sNextColumns) To UBound(sNextColumns)
+                For lColumnIndex = LBound(sFirstColumns) To UBound(sFirstColumns)
                     ' Blank names and R_ID are left out because R_ID already sits in the hidden
                     ' second column.
-                    If Trim(sNextColumns(lColumnIndex)) <> "" And Trim(sNextColumns(lColumnIndex)) <> "R_ID" Then
-                        lsvResults.Columns.Add(Trim(sNextColumns(lColumnIndex)), lsvResults.Width \ 3, HorizontalAlignment.Left)
+                    If Trim(sFirstColumns(lColumnIndex)) <> "" And Trim(sFirstColumns(lColumnIndex)) <> "R_ID" Then
+                        lsvResults.Columns.Add(Trim(sFirstColumns(lColumnIndex)), lsvResults.Width \ 3, HorizontalAlignment.Left)
                     End If
                 Next
             End If
@@ -858,8 +858,8 @@ HandleErr:
             item.SubItems.Add(Trim(sData(0)))
             For lColumnIndex = LBound(sColumns) To UBound(sColumns)
                 If Trim(sColumns(lColumnIndex)) <> "" And Trim(sColumns(lColumnIndex)) <> "R_ID" Then
-                    If lColumnIndex <= UBound(sNextColumns) Then
-                        If Trim(sColumns(lColumnIndex)) = Trim(sNextColumns(lColumnIndex)) Then
+                    If lColumnIndex <= UBound(sFirstColumns) Then
+                        If Trim(sColumns(lColumnIndex)) = Trim(sFirstColumns(lColumnIndex)) Then
                             item.SubItems.Add(Trim(sData(lColumnIndex)))
                         End If
                     End If
@@ -996,7 +996,7 @@ HandleErr:
         Dim Param As clsCommDBParam
         Dim ErrorCode As Integer
         Dim sRID As String
-        Dim iButtons As DialogResult
+        Dim oResponse As DialogResult
 
         On Error GoTo HandleErr
 
@@ -1017,8 +1017,8 @@ HandleErr:
 
         ' MsgBoxResult.Yes and DialogResult.Yes share the value 6, so this comparison holds under
         ' Option Strict Off.
-        iButtons = MsgBox("Are you sure?", MsgBoxStyle.YesNo, "Delete")
-        If iButtons <> DialogResult.Yes Then Exit Sub
+        oResponse = MsgBox("Are you sure?", MsgBoxStyle.YesNo, "Delete")
+        If oResponse <> DialogResult.Yes Then Exit Sub
 
         m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Deleting")
 
